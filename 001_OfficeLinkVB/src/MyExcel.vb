@@ -42,10 +42,9 @@ Public Class MyExcel
             ws = m_EXL.ActiveWorkbook.Worksheets(num)
             ws.Activate()
             WorkSheet = True
-        Catch ex As System.ApplicationException
+        Catch ex As Exception
             ws = Nothing
         End Try
-        ws.Activate()
     End Function
     Public Function Range(ByVal str As String) As Microsoft.Office.Interop.Excel.Range
         Dim Wsheet As Microsoft.Office.Interop.Excel.Worksheet

@@ -286,9 +286,8 @@ class OLInterpreter
         {
             case NUMBER:
                 ol.type = NUMBER;
-                // Pushes the OLData stored in the node rather than a new copy. Because of that,
-                // each evaluation of this expression operates on the same object, and NOT and
-                // MINUS modify that object in place.
+                // Pushes the OLData stored in the node rather than a new copy, so each
+                // evaluation of this expression pushes the same object.
                 ol.val =(object) node1.val;
                 GenCode(PUSH,ol);
                 break;
@@ -498,10 +497,8 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                // Unboxing to long only succeeds if val holds a long. Numbers
-                                // produced by arithmetic or read from a cell are decimal and throw
-                                // InvalidCastException.
-                                work2.val  = (long)dmy.val & (long)work.val;
+                                // Computes on the whole values and gives a decimal, like every number.
+                                work2.val  = (decimal)((long)(decimal)dmy.val & (long)(decimal)work.val);
                                 StackTable.Push(work2);
                             }
                             else 
@@ -521,7 +518,7 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                work2.val  = (long)dmy.val | (long)work.val;
+                                work2.val  = (decimal)((long)(decimal)dmy.val | (long)(decimal)work.val);
                                 StackTable.Push(work2);
                             }
                             else 
@@ -541,7 +538,7 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                work2.val  = (long)dmy.val ^ (long)work.val;
+                                work2.val  = (decimal)((long)(decimal)dmy.val ^ (long)(decimal)work.val);
                                 StackTable.Push(work2);
                             }
                             else 
@@ -782,11 +779,11 @@ class OLInterpreter
                             if(dmy.type==ID) dmy = (OLData)dmy.val;
                             if(dmy.type==NUMBER)
                             {
-                                // Changes the popped object in place. If that object belongs to a
-                                // variable or a literal node, the negated value is left behind and
-                                // shows up on its next use.
-                                dmy.val = -1*(decimal)dmy.val;
-                                StackTable.Push(dmy);
+                                // Pushes a new value, so a variable or a literal keeps its own.
+                                work2 = new OLData();
+                                work2.type = NUMBER;
+                                work2.val = -1*(decimal)dmy.val;
+                                StackTable.Push(work2);
                             }
                             else 
                             {
@@ -810,10 +807,6 @@ class OLInterpreter
                                 if (xRange == null)
                                 {
                                     MyLib.Debug.WriteLine("Range error ("+dmy.val.ToString()+")");
-                                    // On a bad address, the address value itself is overwritten
-                                    // with an empty string.
-                                    dmy.type=STRING;
-                                    dmy.val="";
                                 }
                                 else
                                 {
@@ -834,11 +827,14 @@ class OLInterpreter
                             if(dmy.type==STRING)
                             {
                                 Excel.Range xRange = Xls.Range(dmy.val.ToString());
+                                // The cell's value goes into a new OLData, so the address, which
+                                // may be a variable or a literal, stays as it was.
+                                work2 = new OLData();
                                 if (xRange == null)
                                 {
                                     MyLib.Debug.WriteLine("Range error (" + dmy.val.ToString() + ")");
-                                    dmy.type = STRING;
-                                    dmy.val = "";
+                                    work2.type = STRING;
+                                    work2.val = "";
                                 }
                                 else
                                 {
@@ -849,17 +845,14 @@ class OLInterpreter
                                     decimal chkDecimal;
                                     if(Decimal.TryParse(rangeValue, out chkDecimal))
                                     {
-                                        // Overwrites the operand, which may be a variable's own
-                                        // OLData, so @name replaces that variable's address with
-                                        // the cell's contents.
-                                        dmy.type = NUMBER;
-                                        dmy.val = chkDecimal;
+                                        work2.type = NUMBER;
+                                        work2.val = chkDecimal;
                                     }else{
-                                        dmy.type = STRING;
-                                        dmy.val  = rangeValue;
+                                        work2.type = STRING;
+                                        work2.val  = rangeValue;
                                     }
                                 }
-                                StackTable.Push(dmy);
+                                StackTable.Push(work2);
                             }
                             else
                             {
@@ -874,10 +867,13 @@ class OLInterpreter
                             if(dmy.type==ID) dmy = (OLData)dmy.val;
                             if(dmy.type==NUMBER)
                             {
-                                // Writes an int 1 or 0 over the operand in place. A later operator
-                                // that unboxes it as decimal or bool throws InvalidCastException.
-                                dmy.val = (decimal)dmy.val==0 ? 1 : 0;
-                                StackTable.Push(dmy);
+                                // A comparison's truth value gives its opposite; a number gives the
+                                // number 1 for 0 and 0 otherwise. Either goes into a new OLData.
+                                work2 = new OLData();
+                                work2.type = NUMBER;
+                                if(dmy.val is bool) work2.val = !(bool)dmy.val;
+                                else work2.val = (decimal)dmy.val==0 ? 1m : 0m;
+                                StackTable.Push(work2);
                             }
                             else
                             {

@@ -12,6 +12,15 @@ namespace OfficeLinkPPT
         [DllImport("user32.dll")]
         static extern short GetKeyState(int nVirtKey);
 
+        private KeyboardHook keyHook;
+
+        private void Ribbon1_Load(object sender, Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs e)
+        {
+            Globals.ThisAddIn.Application.WindowActivate += new PowerPoint.EApplication_WindowActivateEventHandler(PPT_WindowActivate);
+            keyHook = new KeyboardHook();
+            keyHook.KeyDown += new KeyEventHandler(keyHook_KeyDown);
+        }
+
         //======= Event 処理 ========================================
         private void keyHook_KeyDown(object sender, KeyEventArgs e)
         {
@@ -212,9 +221,8 @@ namespace OfficeLinkPPT
                 System.IO.StringReader sr = myVBLib.OpenText(comment.Text);
                 // Only comments whose first line is //OFFICELINK, in any case, are run as scripts.
                 // The reader is then positioned after that line, so the parser sees only the
-                // script body. An empty comment gives a null first line, and ToUpper would then
-                // throw.
-                if (sr.ReadLine().ToUpper() == "//OFFICELINK")
+                // script body. An empty comment gives a null first line and is passed over.
+                if ((sr.ReadLine() ?? "").ToUpper() == "//OFFICELINK")
                 { //先頭が //OFFICELINK ですか
                       msg = "Comment:" + comment.Author + "(" +
                           comment.AuthorIndex.ToString() + ")";
