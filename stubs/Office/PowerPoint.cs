@@ -168,8 +168,9 @@ namespace Microsoft.Office.Interop.PowerPoint
             Shape shape;
             if (Clipboard.ContainsImage())
             {
+                // Mono's clipboard may answer ContainsImage but give no image: a default box then.
                 var image = Clipboard.GetImage();
-                shape = Add("Picture", 0, 0, image.Width, image.Height);
+                shape = Add("Picture", 0, 0, image?.Width ?? 100, image?.Height ?? 100);
             }
             else if (Clipboard.ContainsText())
                 shape = Add("Shape", 0, 0, 200, 50, Clipboard.GetText());
