@@ -9,4 +9,4 @@ if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command
 fi
 export MONO_IOMAP=all
 dotnet build OfficeLink.sln
-xvfb-run -a dotnet test OfficeLink.sln --no-build
+xvfb-run -a dotnet test OfficeLink.sln --no-build -m:1
