@@ -33,8 +33,11 @@ namespace OfficeLinkPPT.Tests
             ribbon.RaiseLoad();
             App.RaiseWindowActivate(App.ActiveWindow);
             answered = queued;
-            new MyCSLib().Debug.OpenWindow();
-            Application.OpenForms.OfType<FrmMessage>().Single().Controls[0].Text = "";
+            if (DebugWindow != null)
+            {
+                DebugWindow.Controls[0].Text = "";
+                DebugWindow.Hide();
+            }
             return ribbon;
         }
 
@@ -61,10 +64,15 @@ namespace OfficeLinkPPT.Tests
             return Shape(name, slide).TextFrame.TextRange.Text;
         }
 
+        public static FrmMessage DebugWindow
+        {
+            get { return Application.OpenForms.OfType<FrmMessage>().SingleOrDefault(); }
+        }
+
         /// <summary>What the debug window shows.</summary>
         public static string Debug
         {
-            get { return Application.OpenForms.OfType<FrmMessage>().Single().Controls[0].Text; }
+            get { return DebugWindow.Controls[0].Text; }
         }
 
         /// <summary>Answers the next modal dialog that no earlier call answers, after handing it to seen.</summary>

@@ -11,6 +11,7 @@ namespace OfficeLinkPPT.Tests
         static string Exec(string script)
         {
             Host.Start("<Slide/>");
+            new MyCSLib().Debug.OpenWindow();
             new MyExcel().Open(Host.Book, false);
             OLyacc yacc = new OLyacc();
             yacc.yyopentext(new StringReader(script));

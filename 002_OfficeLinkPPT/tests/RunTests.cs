@@ -22,6 +22,7 @@ namespace OfficeLinkPPT.Tests
         {
             RbnOfficeLink ribbon = Host.Start(TwoSlides);
             string debug = Host.Run(ribbon);
+            Assert.True(Host.DebugWindow.Visible);
             Assert.Equal("one first", Host.Text("T", 1));
             Assert.Equal("two second", Host.Text("T", 2));
             Assert.Equal("=== START ===\r\nSlide:1\r\nComment:Taro(1)\r\nParse phase\r\nExecute phase\r\n"
