@@ -37,6 +37,12 @@ class OLyacc : OLInterpreter
         { "if", IF }, { "else", ELSE }, { "while", WHILE },
     };
 
+    // 二文字の演算子
+    static readonly Dictionary<string, int> PairTable = new Dictionary<string, int>
+    {
+        { "==", EQ }, { "!=", NTE }, { "<=", LE }, { ">=", GE }, { "&&", ANDAND }, { "||", OROR },
+    };
+
     // 二項演算子（優先順位の低い順）
     static readonly int[][] BinaryTable =
     {
@@ -142,12 +148,10 @@ class OLyacc : OLInterpreter
         }
         // 二文字の演算子
         string pair = "" + (char)c + (char)yyin.Peek();
-        int[] pairTokens = { EQ, NTE, LE, GE, ANDAND, OROR };
-        int pairIndex = Array.IndexOf(new string[] { "==", "!=", "<=", ">=", "&&", "||" }, pair);
-        if (pairIndex >= 0)
+        if (PairTable.ContainsKey(pair))
         {
             yyin.Read();
-            return pairTokens[pairIndex];
+            return PairTable[pair];
         }
         if (c == '<') return LT;
         if (c == '>') return GT;
