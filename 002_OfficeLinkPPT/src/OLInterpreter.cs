@@ -139,7 +139,7 @@ class OLInterpreter
     public const int LBL=1002;	// ラベル
     public const int JMP=1003;	// 無条件ジャンプ
     /// <summary>
-    /// Jumps only when the popped condition is a NUMBER whose boolean val is false. Any other type
+    /// Jumps only when the popped condition is a NUMBER whose val is false or 0. Any other type
     /// falls through without jumping.
     /// </summary>
     public const int JPF=1004;	// 条件付ジャンプ
@@ -429,8 +429,9 @@ class OLInterpreter
                 case POP:
                     tgt = (OLData)cd.val;
                     // Copies the value instead of the reference, so later changes to the popped
-                    // object do not reach the variable.
+                    // object, or to the variable it names, do not reach the target.
                     dmy = (OLData)StackTable.Pop();
+                    if(dmy.type==ID) dmy = (OLData)dmy.val;
                     tgt.type = dmy.type;
                     tgt.val  = dmy.val;
                     break;
@@ -454,10 +455,9 @@ class OLInterpreter
                                 work2 = new OLData();
                                 work2.type = NUMBER;
                                 // Both sides are evaluated before this point, so there is no
-                                // short-circuit. val must hold a bool, which comparisons produce,
-                                // even though the type says NUMBER; a decimal here throws
-                                // InvalidCastException.
-                                work2.val  = (bool)dmy.val && (bool)work.val;
+                                // short-circuit. A comparison's bool is taken as it is, and a
+                                // number counts as true unless it is 0.
+                                work2.val  = Convert.ToBoolean(dmy.val) && Convert.ToBoolean(work.val);
                                 StackTable.Push(work2);
                             }
                             else 
@@ -477,7 +477,7 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                work2.val  = (bool)dmy.val || (bool)work.val;
+                                work2.val  = Convert.ToBoolean(dmy.val) || Convert.ToBoolean(work.val);
                                 StackTable.Push(work2);
                             }
                             else 
@@ -563,7 +563,7 @@ class OLInterpreter
                                 work2.val  = (decimal)dmy.val == (decimal)work.val;
                                 StackTable.Push(work2);
                             }
-                            else if(dmy.type==STRING || work.type==STRING)
+                            else if((dmy.type==STRING || work.type==STRING) && dmy.type!=0 && work.type!=0)
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
@@ -670,7 +670,7 @@ class OLInterpreter
                                 work2.val  = (decimal)dmy.val != (decimal)work.val;
                                 StackTable.Push(work2);
                             }
-                            else if(dmy.type==STRING || work.type==STRING)
+                            else if((dmy.type==STRING || work.type==STRING) && dmy.type!=0 && work.type!=0)
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
@@ -697,7 +697,7 @@ class OLInterpreter
                                 work2.val  = (decimal)dmy.val + (decimal)work.val;
                                 StackTable.Push(work2);
                             }
-                            else if((dmy.type==STRING || work.type==STRING))
+                            else if((dmy.type==STRING || work.type==STRING) && dmy.type!=0 && work.type!=0)
                             {
                                 work2 = new OLData();
                                 work2.type = STRING;
@@ -899,9 +899,8 @@ class OLInterpreter
                     if(dmy.type==ID) dmy = (OLData)dmy.val;
                     if(dmy.type==NUMBER)
                     {
-                        // Unboxes as bool, so a plain decimal condition such as 0 or 1 throws
-                        // InvalidCastException.
-                        if(!(bool)dmy.val) 
+                        // A comparison's false, or the number 0, jumps.
+                        if(!Convert.ToBoolean(dmy.val)) 
                         {
                             PPtr=(int)cd.val;
                         }
@@ -1106,11 +1105,7 @@ class OLInterpreter
                 param[i] = (OLData)StackTable.Pop();
                 if(param[i].type==ID) param[i] = (OLData)param[i].val; 
             }
-            // Replace changes slide text only, yet it is skipped when no workbook is active.
-            if( ((Excel._Application)(Xls.EXL)).ActiveWorkbook == null )
-            {
-                return ret;
-            }
+            // Replace changes slide text only, so it needs no workbook.
             switch(num)
             {
                 case 2:
