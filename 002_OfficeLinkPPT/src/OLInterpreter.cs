@@ -89,7 +89,7 @@ class OLInterpreter
 	int PPtr=0;				// プログラムポインタ
 
     MyPowerPoint Ppt = new MyPowerPoint(Globals.ThisAddIn.Application);
-    OfficeLinkPPT.MyCSLib MyLib = new OfficeLinkPPT.MyCSLib();
+    protected OfficeLinkPPT.MyCSLib MyLib = new OfficeLinkPPT.MyCSLib();
 
     //----------------------------------------------
     // 中間コード

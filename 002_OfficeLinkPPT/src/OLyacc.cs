@@ -19,7 +19,6 @@ class OLyacc : OLInterpreter
     int yytokenline;        // 先読みトークンの行
     int yychar;             // 先読みトークン（0 は終端）
     object yylval;          // 先読みトークンの値
-    OfficeLinkPPT.MyCSLib yyLib = new OfficeLinkPPT.MyCSLib();
 
     // 組込関数
     static readonly Dictionary<string, int> FuncTable = new Dictionary<string, int>
@@ -74,7 +73,7 @@ class OLyacc : OLInterpreter
         }
         catch (yySyntaxError)
         {
-            yyLib.Debug.WriteLine("Syntax error (line " + yytokenline + ")");
+            MyLib.Debug.WriteLine("Syntax error (line " + yytokenline + ")");
             return 1;
         }
     }
