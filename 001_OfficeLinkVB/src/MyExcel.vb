@@ -2,8 +2,8 @@ Imports Microsoft.Office.Interop.Excel
 Public Class MyExcel
     Private mSheetNum As Integer
     ''' <summary>
-    ''' Shared, so every MyExcel object drives the same Excel instance, which Open creates on first
-    ''' use.
+    ''' Shared, so every MyExcel object drives the same Excel instance, which Open creates where
+    ''' there is none.
     ''' </summary>
     Private Shared m_EXL As Microsoft.Office.Interop.Excel.Application
     Public ReadOnly Property EXL() As Microsoft.Office.Interop.Excel.Application
@@ -31,6 +31,8 @@ Public Class MyExcel
     Public Sub Quit()
         If Not m_EXL Is Nothing Then
             m_EXL.Quit()
+            ' A quit Excel can't be used again, so the next Open starts a new one.
+            m_EXL = Nothing
         End If
     End Sub
     Public Function WorkSheet(ByVal num) As Boolean

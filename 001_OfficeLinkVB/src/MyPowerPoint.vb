@@ -52,7 +52,7 @@ Public Class MyPowerPoint
         For Each sp As Shape In SldProj.Shapes
             If sp.HasTextFrame = Core.MsoTriState.msoTrue Then
                 Range = sp.TextFrame.TextRange
-                Range = Range.Replace(FindWhat, ReplaceWhat)
+                ReplaceAll(Range, FindWhat, ReplaceWhat)
             End If
 
             ' A table shape has no text frame of its own, so each cell's text is reached
@@ -63,7 +63,7 @@ Public Class MyPowerPoint
                         For Sc As Long = 1 To .Columns.Count
                             If .Cell(Sr, Sc).Shape.HasTextFrame = Core.MsoTriState.msoTrue Then
                                 Range = .Cell(Sr, Sc).Shape.TextFrame.TextRange
-                                Range = Range.Replace(FindWhat, ReplaceWhat)
+                                ReplaceAll(Range, FindWhat, ReplaceWhat)
                             End If
                         Next Sc
                     Next Sr
@@ -75,7 +75,7 @@ Public Class MyPowerPoint
         For Each sp As Shape In SldProj.NotesPage.Shapes
             If sp.HasTextFrame = Core.MsoTriState.msoTrue Then
                 Range = sp.TextFrame.TextRange
-                Range = Range.Replace(FindWhat, ReplaceWhat)
+                ReplaceAll(Range, FindWhat, ReplaceWhat)
             End If
 
             If sp.HasTable = Core.MsoTriState.msoTrue Then
@@ -84,7 +84,7 @@ Public Class MyPowerPoint
                         For Sc As Long = 1 To .Columns.Count
                             If .Cell(Sr, Sc).Shape.HasTextFrame = Core.MsoTriState.msoTrue Then
                                 Range = .Cell(Sr, Sc).Shape.TextFrame.TextRange
-                                Range = Range.Replace(FindWhat, ReplaceWhat)
+                                ReplaceAll(Range, FindWhat, ReplaceWhat)
                             End If
                         Next Sc
                     Next Sr
@@ -104,7 +104,7 @@ Public Class MyPowerPoint
         For Each sp As Shape In SldProj.Shapes
             If sp.HasTextFrame = Core.MsoTriState.msoTrue Then
                 Range = sp.TextFrame.TextRange
-                Range = Range.Replace(FindWhat, ReplaceWhat)
+                ReplaceAll(Range, FindWhat, ReplaceWhat)
             End If
 
             If sp.HasTable = Core.MsoTriState.msoTrue Then
@@ -113,7 +113,7 @@ Public Class MyPowerPoint
                         For Sc As Long = 1 To .Columns.Count
                             If .Cell(Sr, Sc).Shape.HasTextFrame = Core.MsoTriState.msoTrue Then
                                 Range = .Cell(Sr, Sc).Shape.TextFrame.TextRange
-                                Range = Range.Replace(FindWhat, ReplaceWhat)
+                                ReplaceAll(Range, FindWhat, ReplaceWhat)
                             End If
                         Next Sc
                     Next Sr
@@ -124,7 +124,7 @@ Public Class MyPowerPoint
         For Each sp As Shape In SldProj.NotesPage.Shapes
             If sp.HasTextFrame = Core.MsoTriState.msoTrue Then
                 Range = sp.TextFrame.TextRange
-                Range = Range.Replace(FindWhat, ReplaceWhat)
+                ReplaceAll(Range, FindWhat, ReplaceWhat)
             End If
 
             If sp.HasTable = Core.MsoTriState.msoTrue Then
@@ -133,7 +133,7 @@ Public Class MyPowerPoint
                         For Sc As Long = 1 To .Columns.Count
                             If .Cell(Sr, Sc).Shape.HasTextFrame = Core.MsoTriState.msoTrue Then
                                 Range = .Cell(Sr, Sc).Shape.TextFrame.TextRange
-                                Range = Range.Replace(FindWhat, ReplaceWhat)
+                                ReplaceAll(Range, FindWhat, ReplaceWhat)
                             End If
                         Next Sc
                     Next Sr
@@ -143,18 +143,29 @@ Public Class MyPowerPoint
     End Sub
 
     ''' <summary>
+    ''' Replaces every occurrence in the range. Each search starts after the text just put in, so
+    ''' text that holds FindWhat is not replaced again.
+    ''' </summary>
+    Private Sub ReplaceAll(ByVal Range As TextRange, ByVal FindWhat As String, ByVal ReplaceWhat As String)
+        Dim Found As TextRange = Range.Replace(FindWhat, ReplaceWhat)
+        Do Until Found Is Nothing
+            Found = Range.Replace(FindWhat, ReplaceWhat, Found.Start + Found.Length - 1)
+        Loop
+    End Sub
+
+    ''' <summary>
     ''' Lays a picture over the named shape's box, using the same left, top, width and height. The
     ''' named shape stays where it is, under the picture.
     ''' </summary>
     Public Function SetPicture(ByVal sId As Integer, ByVal shapeName As String, ByVal fPath As String) As Boolean
         Dim ppPresentation As Presentation = PPT.ActivePresentation
         Dim ppSlide As Slide = ppPresentation.Slides(sId)
-        Dim ppShape As Shape = ppSlide.Shapes.Item(shapeName)
 
         Dim ret As Boolean = False
-        If ppShape Is Nothing Then Return ret
 
         Try
+            Dim ppShape As Shape = ppSlide.Shapes.Item(shapeName)
+            If ppShape Is Nothing Then Return ret
             ' LinkToFile False with SaveWithDocument True embeds the image, so the presentation
             ' does not need the file later. Any failure yields False.
             ppSlide.Shapes.AddPicture(fPath, False, True, ppShape.Left, ppShape.Top, ppShape.Width, ppShape.Height)
@@ -196,13 +207,17 @@ Public Class MyPowerPoint
     End Function
 
     ''' <summary>
-    ''' Pastes the clipboard onto slide sId and fits the result to the named shape's box. There is
-    ''' no Try, so paste errors reach the caller.
+    ''' Pastes the clipboard onto slide sId and fits the result to the named shape's box. A missing
+    ''' shape gives False; there is no Try around the paste, so paste errors reach the caller.
     ''' </summary>
     Public Function SetObject(ByVal sId As Integer, ByVal shapeName As String) As Boolean
         Dim PresProj As Presentation = PPT.ActivePresentation
         Dim SldProj As Slide = PresProj.Slides(sId)
-        Dim BaseShape As Shape = SldProj.Shapes.Item(shapeName)
+        Dim BaseShape As Shape = Nothing
+        Try
+            BaseShape = SldProj.Shapes.Item(shapeName)
+        Catch
+        End Try
 
         If BaseShape Is Nothing Then Return False
 

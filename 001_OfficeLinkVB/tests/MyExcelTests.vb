@@ -59,9 +59,13 @@ Public Class MyExcelTests
         Assert.True(xls.EXL.Visible)
         xls.Close()
         Assert.NotNull(xls.EXL.ActiveWorkbook)
+        Dim first As Microsoft.Office.Interop.Excel.Application = xls.EXL
         xls.Quit()
-        Assert.Null(xls.EXL.ActiveWorkbook)
-        Assert.False(xls.EXL.Visible)
+        Assert.Null(first.ActiveWorkbook)
+        Assert.False(first.Visible)
+        Assert.NotNull(xls.Open(Book, False))
+        Assert.NotSame(first, xls.EXL)
+        xls.Quit()
     End Sub
 
 End Class

@@ -6,6 +6,10 @@ Public Class MyPowerPointTests
         Call New MyPowerPoint(app).Replace(2, "{x}", "9")
         Assert.Equal("a {x};", Texts(app.ActivePresentation.Slides(1)))
         Assert.Equal("b 9;9;say 9;", Texts(app.ActivePresentation.Slides(2)))
+
+        app.ActivePresentation.Slides(2).Shapes.Item("T").TextFrame.TextRange.Text = "{y} b {y}"
+        Call New MyPowerPoint(app).Replace(2, "{y}", "{y}!")
+        Assert.Equal("{y}! b {y}!;9;say 9;", Texts(app.ActivePresentation.Slides(2)))
     End Sub
 
     <Fact>

@@ -240,14 +240,17 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class TextRange
     {
         public string Text { get; set; }
+        /// <summary>The 1-based position of the range's first character, and its number of characters.</summary>
+        public int Start { get; private set; } = 1;
+        public int Length => Text.Length;
 
-        /// <summary>Replaces the first occurrence; the new text's range, or null where the text is not there.</summary>
-        public TextRange Replace(string FindWhat, string ReplaceWhat)
+        /// <summary>Replaces the first occurrence after the After'th character; the new text's range, or null where the text is not there or is empty.</summary>
+        public TextRange Replace(string FindWhat, string ReplaceWhat, int After = 0)
         {
-            int at = Text.IndexOf(FindWhat, StringComparison.Ordinal);
+            int at = FindWhat.Length > 0 && After < Text.Length ? Text.IndexOf(FindWhat, After, StringComparison.Ordinal) : -1;
             if (at < 0) return null;
             Text = Text.Substring(0, at) + ReplaceWhat + Text.Substring(at + FindWhat.Length);
-            return new TextRange { Text = ReplaceWhat };
+            return new TextRange { Text = ReplaceWhat, Start = at + 1 };
         }
     }
 
