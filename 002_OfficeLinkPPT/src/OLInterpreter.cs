@@ -196,6 +196,8 @@ class OLInterpreter
     public void CloseOffice()
     {
         if(Xls.EXL!=null) Xls.Quit();
+        // Excel is quit here, so the finalizer is not left to quit the Excel of a later run.
+        GC.SuppressFinalize(this);
     }
 
     //----------------------------------------------
@@ -1011,6 +1013,7 @@ class OLInterpreter
         }
         catch(Exception e1)
         {
+            MyLib.Debug.WriteLine("Execute error. 'OpenExcel()'");
         }
         
         // Always false; callers ignore the result.
@@ -1062,7 +1065,7 @@ class OLInterpreter
             }
 
             // Checked only after the arguments are popped, so the stack stays balanced when no
-            // workbook is open. A null Xls.EXL throws here and is silently caught.
+            // workbook is open. A null Xls.EXL throws here, and the catch reports it.
             if( ((Excel._Application)(Xls.EXL)).ActiveWorkbook == null )
             {
                 return ret;
@@ -1088,6 +1091,7 @@ class OLInterpreter
         }
         catch(Exception e1)
         {
+            MyLib.Debug.WriteLine("Execute error. 'SelectSheet()'");
         }
         return ret;
     }
@@ -1210,6 +1214,7 @@ class OLInterpreter
         }
         catch(Exception e1)
         {
+            MyLib.Debug.WriteLine("Execute error. 'SetExcelObject()'");
         }
         return ret;
     }

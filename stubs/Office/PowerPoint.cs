@@ -15,7 +15,7 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public enum PpPasteDataType { ppPasteDefault = 0, ppPasteBitmap = 1, ppPasteEnhancedMetafile = 2, ppPasteMetafilePicture = 3 }
 
-    public enum PpSelectionType { ppSelectionNone = 0, ppSelectionShapes = 2 }
+    public enum PpSelectionType { ppSelectionNone = 0, ppSelectionSlides = 1, ppSelectionShapes = 2 }
 
     public delegate void EApplication_WindowActivateEventHandler(Presentation Pres, DocumentWindow Wn);
 

@@ -98,6 +98,7 @@ namespace OfficeLinkPPT
             edtName.Text = "";
             if (select == null) return;
             if (select.Type == PowerPoint.PpSelectionType.ppSelectionNone) return;
+            if (select.Type == PowerPoint.PpSelectionType.ppSelectionSlides) return;
             if (select.ShapeRange == null) return;
             // Nothing happens when more than one shape is selected; the name box has already been
             // cleared.
@@ -124,6 +125,7 @@ namespace OfficeLinkPPT
             PowerPoint.Selection select = PPT.ActiveWindow.Selection;
             if (select == null) return;
             if (select.Type == PowerPoint.PpSelectionType.ppSelectionNone) return;
+            if (select.Type == PowerPoint.PpSelectionType.ppSelectionSlides) return;
             if (select.ShapeRange == null) return;
             if (select.ShapeRange.Count > 1) return;
 
@@ -191,6 +193,7 @@ namespace OfficeLinkPPT
             PowerPoint.Selection select = myPPT.PPT.ActiveWindow.Selection;
             if (select == null) return;
             if (select.Type == PowerPoint.PpSelectionType.ppSelectionNone) return;
+            if (select.Type == PowerPoint.PpSelectionType.ppSelectionSlides) return;
             if (select.ShapeRange == null) return;
             if (select.ShapeRange.Count > 1) return;
             myPPT.SetObject();
