@@ -51,9 +51,9 @@ Public Class MyExcel
     Public Function Range(ByVal str As String) As Microsoft.Office.Interop.Excel.Range
         Dim Wsheet As Microsoft.Office.Interop.Excel.Worksheet
         ' The lookup runs on the active sheet, so select the sheet first with WorkSheet.
-        Wsheet = m_EXL.ActiveSheet
         Range = Nothing
         Try
+            Wsheet = m_EXL.ActiveSheet
             Range = Wsheet.Range(str)
 
         Catch ex As Exception
@@ -61,9 +61,9 @@ Public Class MyExcel
     End Function
     Public Function Chart(ByVal str As String) As Microsoft.Office.Interop.Excel.ChartObject
         Dim WSheet As Microsoft.Office.Interop.Excel.Worksheet
-        WSheet = m_EXL.ActiveSheet
         Chart = Nothing
         Try
+            WSheet = m_EXL.ActiveSheet
             Chart = WSheet.ChartObjects(str)
             Chart.Select()
         Catch ex As Exception
@@ -71,9 +71,9 @@ Public Class MyExcel
     End Function
     Public Function Shape(ByVal str As String) As Microsoft.Office.Interop.Excel.Shape
         Dim Wsheet As Microsoft.Office.Interop.Excel.Worksheet
-        Wsheet = m_EXL.ActiveSheet
         Shape = Nothing
         Try
+            Wsheet = m_EXL.ActiveSheet
             Shape = Wsheet.Shapes.Item(str)
         Catch ex As Exception
         End Try

@@ -24,6 +24,8 @@ Public Class MyExcelTests
     <Fact>
     Public Sub RangeChartAndShapeGiveNothingWhereThereIsNone()
         Dim xls As New MyExcel()
+        xls.Quit()
+        Assert.Null(xls.Range("A1"))
         xls.Open(Book, False)
         Assert.Equal("", xls.Range("A1:C4").Text)
         Assert.Null(xls.Range("not an address"))

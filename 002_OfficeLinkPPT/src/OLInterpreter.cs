@@ -560,9 +560,9 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                // Unboxing as decimal throws InvalidCastException if a NUMBER
-                                // holds a bool, for example the result of another comparison.
-                                work2.val  = (decimal)dmy.val == (decimal)work.val;
+                                // A comparison's bool counts as 1 or 0, so two comparisons can
+                                // be compared.
+                                work2.val  = Convert.ToDecimal(dmy.val) == Convert.ToDecimal(work.val);
                                 StackTable.Push(work2);
                             }
                             else if((dmy.type==STRING || work.type==STRING) && dmy.type!=0 && work.type!=0)
@@ -669,7 +669,7 @@ class OLInterpreter
                             {
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                work2.val  = (decimal)dmy.val != (decimal)work.val;
+                                work2.val  = Convert.ToDecimal(dmy.val) != Convert.ToDecimal(work.val);
                                 StackTable.Push(work2);
                             }
                             else if((dmy.type==STRING || work.type==STRING) && dmy.type!=0 && work.type!=0)
@@ -761,10 +761,14 @@ class OLInterpreter
                             if(dmy.type==ID) dmy = (OLData)dmy.val;
                             if((dmy.type==NUMBER && work.type==NUMBER))
                             {
+                                // A zero divisor stops the script, as a type error does.
+                                if((decimal)work.val == 0)
+                                {
+                                    MyLib.Debug.WriteLine("Divide by zero (/)");
+                                    return ;
+                                }
                                 work2 = new OLData();
                                 work2.type = NUMBER;
-                                // A zero divisor throws DivideByZeroException, which nothing in
-                                // Execute catches.
                                 work2.val  = (decimal)dmy.val / (decimal)work.val;
                                 StackTable.Push(work2);
                             }
@@ -802,8 +806,8 @@ class OLInterpreter
                             if(dmy.type==ID) dmy = (OLData)dmy.val;
                             // Left side is a cell address string such as "B3". The value is
                             // written as text, the assignment pushes nothing, and a script
-                            // variable is never changed by it.
-                            if(dmy.type==STRING)
+                            // variable is never changed by it. A variable never set is no value.
+                            if(dmy.type==STRING && work.type!=0)
                             {
                                 Excel.Range xRange = Xls.Range(dmy.val.ToString());
                                 if (xRange == null)

@@ -29,6 +29,7 @@ namespace OfficeLinkPPT.Tests
         [InlineData("-2 * 3 + 0.5", "-5.5")]
         [InlineData("\"n\" + 1 + 2", "n12")]
         [InlineData("1 + 2 == 3", "True")]
+        [InlineData("(1 < 2) == (2 < 3)", "True")]
         [InlineData("\"a\" != \"b\"", "True")]
         [InlineData("1 < 2 && 2 <= 1", "False")]
         [InlineData("2 > 3 || 3 >= 3", "True")]
@@ -65,7 +66,9 @@ namespace OfficeLinkPPT.Tests
         public void TypeErrorsStopTheScript()
         {
             Assert.Equal("7|Type error (-);", Exec("x = \"a\" - 1;\n@\"A1\" = 1;"));
+            Assert.Equal("7|Divide by zero (/);", Exec("x = 1 / 0;\n@\"A1\" = 1;"));
             Assert.Equal("7|Type error (@);", Exec("@\"A1\" = @5;"));
+            Assert.Equal("7|Type error (=);", Exec("@\"A1\" = never;"));
             Assert.Equal("7|Type error (+);", Exec("x = never + \"a\";\n@\"A1\" = 1;"));
             Assert.Equal("7|Type error (==);", Exec("s = \"x\"; if (s == never) @\"A1\" = 1;"));
             Assert.Equal("7|Type error (!=);", Exec("x = \"a\" != never;\n@\"A1\" = 1;"));
