@@ -247,7 +247,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Replaces the first occurrence after the After'th character; the new text's range, or null where the text is not there or is empty.</summary>
         public TextRange Replace(string FindWhat, string ReplaceWhat, int After = 0)
         {
-            int at = FindWhat.Length > 0 && After < Text.Length ? Text.IndexOf(FindWhat, After, StringComparison.Ordinal) : -1;
+            int at = FindWhat.Length > 0 ? Text.IndexOf(FindWhat, After, StringComparison.Ordinal) : -1;
             if (at < 0) return null;
             Text = Text.Substring(0, at) + ReplaceWhat + Text.Substring(at + FindWhat.Length);
             return new TextRange { Text = ReplaceWhat, Start = at + 1 };
