@@ -159,7 +159,7 @@ class OLInterpreter
     public const int FUNC_INPUT = 8;
 
     /// <summary>
-    /// These three ids, and FUNC_INPUT, are accepted by Execute but do nothing. Their arguments
+    /// These two ids, and FUNC_INPUT, are accepted by Execute but do nothing. Their arguments
     /// stay on the stack.
     /// </summary>
     public const int FUNC_SELECT_SLIDE = 9;
@@ -223,8 +223,7 @@ class OLInterpreter
     {
         // Adds a placeholder entry. DefineLabel later overwrites it with the label's position in
         // CodeTable, and the returned index is the label number used by LBL, JMP and JPF.
-        int num=0;
-        LabelTable.Add(num);
+        LabelTable.Add(0);
         return LabelTable.Count-1;
     }
     // ラベルテーブルの編集
@@ -290,19 +289,19 @@ class OLInterpreter
                 ol.type = NUMBER;
                 // Pushes the OLData stored in the node rather than a new copy, so each
                 // evaluation of this expression pushes the same object.
-                ol.val =(object) node1.val;
+                ol.val = node1.val;
                 GenCode(PUSH,ol);
                 break;
 
             case STRING:
                 ol.type  = STRING;
-                ol.val = (object)node1.val;
+                ol.val = node1.val;
                 GenCode(PUSH,ol);
                 break;
 
             case ID:	
                 ol.type = ID;
-                ol.val  =(object) node1.val;
+                ol.val  = node1.val;
                 GenCode(PUSH,ol);
                 break;
 
@@ -310,7 +309,7 @@ class OLInterpreter
                 // Any node type other than a literal or an ID becomes CALC with that type, so the
                 // operator token must match a case in Execute's CALC switch, or the CALC does
                 // nothing.
-                GenCode(CALC,(object)node1.type);
+                GenCode(CALC,node1.type);
                 break;
         }
 
@@ -1070,7 +1069,7 @@ class OLInterpreter
 
             // Checked only after the arguments are popped, so the stack stays balanced when no
             // workbook is open. A null Xls.EXL throws here, and the catch reports it.
-            if( ((Excel._Application)(Xls.EXL)).ActiveWorkbook == null )
+            if( Xls.EXL.ActiveWorkbook == null )
             {
                 return ret;
             }
@@ -1187,7 +1186,7 @@ class OLInterpreter
                 param[i] = (OLData)StackTable.Pop();
                 if(param[i].type==ID) param[i] = (OLData)param[i].val; 
             }
-            if( ((Excel._Application)(Xls.EXL)).ActiveWorkbook == null )
+            if( Xls.EXL.ActiveWorkbook == null )
             {
                 return ret;
             }

@@ -11,12 +11,7 @@ using System.Xml.Linq;
 
 namespace Microsoft.Office.Interop.Excel
 {
-    public interface _Application
-    {
-        Workbook ActiveWorkbook { get; }
-    }
-
-    public class Application : _Application
+    public class Application
     {
         Form window;
         internal readonly List<Workbook> open = new List<Workbook>();
