@@ -110,7 +110,7 @@ namespace OfficeLinkPPT
             {
                 foreach (PowerPoint.Shape i in sld.Shapes)
                 {
-                    if ((object)i == (object)select.ShapeRange[1])
+                    if (i == select.ShapeRange[1])
                     {
                         edtName.Text = i.Name;
                     }
@@ -131,7 +131,7 @@ namespace OfficeLinkPPT
 
             // ShapeRange is indexed from 1, so this is the only selected shape.
             PowerPoint.Shape shp = select.ShapeRange[1];
-            string tmp = shp.Name;
+            string oldName = shp.Name;
             // If the new name is rejected, the old name is written back so the shape keeps a name.
             // An empty or whitespace-only box yields an empty trimmed name.
             try
@@ -140,14 +140,13 @@ namespace OfficeLinkPPT
             }
             catch (Exception)
             {
-                shp.Name = tmp;
+                shp.Name = oldName;
             }
         }
         
         private void btnRun_Click(object sender, Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs e)
         {
             MyPowerPoint myPPT = new MyPowerPoint(Globals.ThisAddIn.Application);
-            MyVBLib myVBLib = new MyVBLib();
             MyCSLib myCSLib = new MyCSLib();
 
             if (MessageBox.Show("OfficeLink を実行しますか?", "OfficeLink", MessageBoxButtons.YesNo) == DialogResult.Yes)
@@ -175,11 +174,11 @@ namespace OfficeLinkPPT
                     // The current slide is taken from the active window, which is the new copy
                     // when the copy option is on.
                     PowerPoint.Slide slide = (PowerPoint.Slide)myPPT.PPT.ActiveWindow.View.Slide;
-                    prase_and_exeute_one_slide((PowerPoint.Slide)slide, yacc, this.chkView.Checked);
+                    parse_and_execute_one_slide(slide, yacc, this.chkView.Checked);
                 }
                 else
                 {      //全体に対して実行する場合
-                    prase_and_exeute(myPPT, yacc, this.chkView.Checked);
+                    parse_and_execute(myPPT, yacc, this.chkView.Checked);
                 }
                 myCSLib.Debug.WriteLine("=== END ===\n");
                 yacc.yyclose_office();
@@ -198,8 +197,8 @@ namespace OfficeLinkPPT
             if (select.ShapeRange.Count > 1) return;
             myPPT.SetObject();
         }
-        //========== prase_and_execute ==========
-        void prase_and_exeute(MyPowerPoint ppt, OLyacc yacc, bool vflg)
+        //========== parse_and_execute ==========
+        void parse_and_execute(MyPowerPoint ppt, OLyacc yacc, bool vflg)
         {
             foreach (PowerPoint.Slide slide in ppt.PPT.ActivePresentation.Slides)
             {
@@ -207,11 +206,11 @@ namespace OfficeLinkPPT
                 // parsed, so the slide is shown while its scripts run.
                 slide.Select();
                 Application.DoEvents();
-                prase_and_exeute_one_slide(slide, yacc, vflg);
+                parse_and_execute_one_slide(slide, yacc, vflg);
             }
         }
 
-        void prase_and_exeute_one_slide(PowerPoint.Slide slide, OLyacc yacc, bool vflg)
+        void parse_and_execute_one_slide(PowerPoint.Slide slide, OLyacc yacc, bool vflg)
         {
             MyCSLib myCSLib = new MyCSLib();
             MyVBLib myVBLib = new MyVBLib();
