@@ -6,7 +6,7 @@ using PowerPoint = Microsoft.Office.Interop.PowerPoint;
 
 namespace OfficeLinkPPT.Tests
 {
-    /// <summary>The Run button's jobs, with scripts kept in slide comments.</summary>
+    /// <summary>The Run button, running scripts kept in slide comments.</summary>
     public class RunTests
     {
         static readonly string Open = "OpenExcel(\"" + Host.Book + "\");\n";
